@@ -319,6 +319,7 @@ Public Class ACT2Com
         ' Get the current user to change the description in the ACT! Group
         g_descriptor.SetValue(act_group, g_resFile.GetString(("Revised by ")) + g_act.CurrentUser.DisplayName + " " + System.DateTime.Now.ToString)
         act_group.Update()
+        UpdateActGroup = True
     End Function
 
     Public Function AddActGroup(ByVal p_group As String) As Boolean
