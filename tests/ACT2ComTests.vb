@@ -48,6 +48,10 @@ Public Class ACT2ComTests
         Return act.Contacts.GetContactFieldDescriptor(name).GetValue(contact)
     End Function
 
+    Private Function FullNames(ByVal list As String, ByVal record As String) As IEnumerable(Of String)
+        Return XDocument.Parse(list).Descendants(record).Select(Function(c) c.Element("fullname").Value)
+    End Function
+
     <Fact>
     Public Sub ActInstalled_IsTrueWhenTheFrameworkCanBeCreated()
         Assert.True(component.ActInstalled())
@@ -192,8 +196,7 @@ Public Class ACT2ComTests
     <Fact>
     Public Sub GetContactsList_ListsEveryContactThatIsNotAUser()
         LogOn()
-        Dim names = XDocument.Parse(component.GetContactsList()).Descendants("contact").Select(Function(c) c.Element("fullname").Value)
-        Assert.Equal({"Ann Lee", "Bob Stone"}, names)
+        Assert.Equal({"Ann Lee", "Bob Stone"}, FullNames(component.GetContactsList(), "contact"))
     End Sub
 
     <Fact>
@@ -209,8 +212,7 @@ Public Class ACT2ComTests
     <Fact>
     Public Sub GetUsersList_ListsTheUsersOwnRecords()
         LogOn()
-        Dim names = XDocument.Parse(component.GetUsersList()).Descendants("user").Select(Function(c) c.Element("fullname").Value)
-        Assert.Equal({"Chris Admin", "Front Desk"}, names)
+        Assert.Equal({"Chris Admin", "Front Desk"}, FullNames(component.GetUsersList(), "user"))
     End Sub
 
     <Fact>
