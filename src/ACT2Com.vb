@@ -317,7 +317,7 @@ Public Class ACT2Com
         act_group = g_group_list.Item(0)
         g_descriptor = g_act.Groups.GetGroupFieldDescriptor("TBL_GROUP.DESCRIPTION")
         ' Get the current user to change the description in the ACT! Group
-        g_descriptor.SetValue(act_group, g_resFile.GetString(("Revised by ")) + g_act.CurrentUser.DisplayName + " " + System.DateTime.Now.ToString)
+        g_descriptor.SetValue(act_group, g_resFile.GetString("Revised by ") + g_act.CurrentUser.DisplayName + " " + System.DateTime.Now.ToString)
         act_group.Update()
         UpdateActGroup = True
     End Function
@@ -334,7 +334,7 @@ Public Class ACT2Com
             groupobject.Name = p_group
 
             g_descriptor = g_act.Groups.GetGroupFieldDescriptor("TBL_GROUP.DESCRIPTION")
-            g_descriptor.SetValue(groupobject, g_resFile.GetString(("Prepared by ")) + g_act.CurrentUser.DisplayName + " " + System.DateTime.Now.ToString)
+            g_descriptor.SetValue(groupobject, g_resFile.GetString("Prepared by ") + g_act.CurrentUser.DisplayName + " " + System.DateTime.Now.ToString)
             groupobject.Update()
             g_group_list = Me.GetGroupList(groupobject)
             l_return = True
@@ -354,7 +354,7 @@ Public Class ACT2Com
         Dim RenameGroup As String
         Try
             'rename current group 
-            RenameGroup = p_group + " (" + g_resFile.GetString(("PKS Backup")) + " @" + Date.Now.ToString("yyyy-MM-dd HH:mm:ss") + ")"
+            RenameGroup = p_group + " (" + g_resFile.GetString("PKS Backup") + " @" + Date.Now.ToString("yyyy-MM-dd HH:mm:ss") + ")"
             RenameActGroup = False
             ' GetGroup returns Nothing when no group has this name. Setting Name then throws, the
             ' error is logged, and the result stays False.
@@ -454,7 +454,7 @@ Public Class ACT2Com
                 g_act = Nothing
             End If
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
             LogMessage("Error: " + ex.Message + "function: Dispose", ex.StackTrace)
         End Try
 
