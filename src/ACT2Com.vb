@@ -107,7 +107,6 @@ Public Class ACT2Com
         Dim aContact As Act.Framework.Contacts.Contact = Nothing
         Dim text As String
         Dim foundContact As Act.Framework.Contacts.ContactList
-        Dim t_guid As Guid
         Dim t_list_guid() As Guid
         Dim currContact As Act.Framework.Contacts.Contact
 
@@ -121,8 +120,7 @@ Public Class ACT2Com
                 Try
                     ' build GUID to search
                     ReDim t_list_guid(0)
-                    t_guid = New Guid(p_keylink)
-                    t_list_guid(0) = t_guid
+                    t_list_guid(0) = New Guid(p_keylink)
 
                     ' search contact in ACT
                     foundContact = g_act.Contacts.GetContactsByID(Nothing, t_list_guid)
@@ -225,7 +223,6 @@ Public Class ACT2Com
 
     ' verify if group exist if yes return true and global var group_list set
     Public Function GroupExist(ByVal p_groupe_name As String) As Boolean
-        Dim IsGroupExist As Boolean = False
         Dim l_return As Boolean = False
 
         Try
@@ -235,9 +232,8 @@ Public Class ACT2Com
                 ' only on a match, so when the name is not found it keeps whatever group was set
                 ' before.
                 If found.Name.Equals(p_groupe_name) Then
-                    IsGroupExist = True
                     g_group_list = GetGroupList(found)
-                    l_return = IsGroupExist
+                    l_return = True
                     Exit For
                 End If
             Next
