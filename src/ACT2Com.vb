@@ -54,13 +54,13 @@ Public Class ACT2Com
             Dim i As Integer
             Dim e_contact As Object
 
-            Dim t_list = p_contacts.Split(g_c_s)
+            Dim t_list = p_contacts.Split(g_contact_separator)
             For i = 0 To t_list.Length - 1
                 ' Always creates a new contact and never looks for an existing one, unlike
                 ' AddContact.
                 e_contact = g_act.Contacts.CreateContact
 
-                Dim p_list = t_list(i).Split(g_p_s)
+                Dim p_list = t_list(i).Split(g_person_separator)
                 With e_contact
                     .FullName = p_list(1).ToString + " " + p_list(2).ToString
                     .Company = p_list(3).ToString
@@ -415,8 +415,8 @@ Public Class ACT2Com
             g_lookupTable = New Hashtable
             g_TaskToUpdateList = New Collection
             g_TaskToClearList = New Collection
-            g_c_s = p_contact_spearator
-            g_p_s = p_person_spearator
+            g_contact_separator = p_contact_spearator
+            g_person_separator = p_person_spearator
 
         Catch ex As Exception
             MsgBox(ex.Message)

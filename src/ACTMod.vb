@@ -19,8 +19,8 @@ Friend Module ACTMod
     ''' run time.
     ''' </summary>
     Friend g_group_list As Object
-    Friend g_c_s As String
-    Friend g_p_s As String
+    Friend g_contact_separator As String
+    Friend g_person_separator As String
     Friend g_PKSAppPath As String
 
     'Touch Screen Task to update reality check before entering Act Actions
